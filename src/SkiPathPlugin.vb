@@ -452,8 +452,8 @@ Public Class SkiPathPlugin
         Dim slopeArray(DN - 1) As Double 'store slope values for each point
 
         ' 2.b - Calculate the dxReal/dyReal change component between each consecutive point.
-        dxGrid = (iEndCell - iStartCell) / DN
-        dyGrid = (jEndCell - jStartCell) / DN
+        dxGrid = (iEndCell - iStartCell) / (DN - 1)
+        dyGrid = (jEndCell - jStartCell) / (DN - 1)
 
         ' 2.c - Use Pythagoras' Theorem to calculate the actual distance between the points
         dCell = Math.Sqrt(Math.Pow(dxGrid, 2) + Math.Pow(dyGrid, 2)) 'calculates DISTANCE between 2 points

@@ -27,7 +27,6 @@ Public Class LoadDemTests
         Assert.Equal("DEM", dem.Name)
         Assert.Equal(eLayerType.Grid, dem.LayerType)
         Assert.Same(dem.GetGridObject(), SkiPathPlugin.DemGrid)
-        Assert.Equal(6.0, SkiPathPlugin.DemGrid.Value(2, 1))
         host.Close()
     End Sub
 

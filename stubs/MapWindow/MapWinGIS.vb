@@ -187,7 +187,6 @@ Namespace MapWinGIS
                         _cells.Add(reader.Fields.Select(Function(f) f.Value).ToList())
                     End While
                 End Using
-                _fileName = ShapefileName
                 Return True
             Catch ex As Exception
                 Return False

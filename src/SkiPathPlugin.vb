@@ -456,7 +456,7 @@ Public Class SkiPathPlugin
         dyGrid = (jEndCell - jStartCell) / (DN - 1)
 
         ' 2.c - Use Pythagoras' Theorem to calculate the actual distance between the points
-        dCell = Math.Sqrt(Math.Pow(dxGrid, 2) + Math.Pow(dyGrid, 2)) 'calculates DISTANCE between 2 points
+        dCell = Math.Sqrt(Math.Pow(dxGrid * dxReal, 2) + Math.Pow(dyGrid * dyReal, 2)) 'calculates DISTANCE between 2 points in map units
 
         'add the distance and elevation to array
         For m As Integer = 0 To DN - 1 'all elements in DEM array
@@ -490,11 +490,12 @@ Public Class SkiPathPlugin
 
             ' The absolute difference makes uphill and downhill stretches count the same.
             Dim heightDiff As Double = Math.Abs(elevationArray(k) - elevationArray(k + 1))
-            ' Rise per sample step, with dCell as the run. If both clicks fall in the same cell,
-            ' dCell is 0 and this gives NaN or infinity.
-            Dim slopeRadians As Double = heightDiff / dCell
+            ' The angle of the rise over the run dCell. If both clicks fall in the same cell, dCell
+            ' and the rise are 0, and Atan2 gives a level 0.
+            Dim slopeRadians As Double = Math.Atan2(heightDiff, dCell)
 
-            slopeArray(k) = slopeRadians
+            ' The risk bands in AnalyzeRisk are in degrees.
+            slopeArray(k) = slopeRadians * 180 / Math.PI
 
         Next
 

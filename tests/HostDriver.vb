@@ -72,24 +72,24 @@ Module HostDriver
         Return offered.Single()
     End Function
 
-    ''' <summary>Writes an ESRI ASCII grid of 1 m cells with its lower left corner at (1000, 2000).</summary>
-    Function WriteDem(ByVal rows As Double()()) As String
+    ''' <summary>Writes an ESRI ASCII grid of square cells, 1 m unless given, with its lower left corner at (1000, 2000).</summary>
+    Function WriteDem(ByVal rows As Double()(), Optional ByVal cellSize As Double = 1) As String
         Dim demFile As String = Path.GetTempFileName() & ".asc"
         Dim lines As New List(Of String) From {
-            "ncols " & rows(0).Length, "nrows " & rows.Length, "xllcorner 1000", "yllcorner 2000", "cellsize 1", "NODATA_value -9999"}
+            "ncols " & rows(0).Length, "nrows " & rows.Length, "xllcorner 1000", "yllcorner 2000", "cellsize " & cellSize, "NODATA_value -9999"}
         lines.AddRange(rows.Select(Function(r) String.Join(" ", r.Select(Function(v) v.ToString(CultureInfo.InvariantCulture)))))
         File.WriteAllLines(demFile, lines)
         File.WriteAllText(Path.ChangeExtension(demFile, ".prj"), "PROJCS[""test""]")
         Return demFile
     End Function
 
-    ''' <summary>A DEM of one row of 100 cells whose heights climb 1, 5, 10 and 20 m a cell over four stretches.</summary>
+    ''' <summary>A DEM of one row of 100 cells of 10 m whose slope is 1, 5.1, 10.1 and 20.1 degrees over four stretches.</summary>
     Function BandedDem() As String
         Dim heights(99) As Double
         For c As Integer = 1 To 99
-            heights(c) = heights(c - 1) + {1, 5, 10, 20}((c - 1) \ 25)
+            heights(c) = heights(c - 1) + 10 * Math.Tan({1, 5.1, 10.1, 20.1}((c - 1) \ 25) * Math.PI / 180)
         Next
-        Return WriteDem({heights})
+        Return WriteDem({heights}, 10)
     End Function
 
     ''' <summary>Presses a mouse button on the map at the centre of a cell of the loaded DEM.</summary>

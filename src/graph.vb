@@ -15,8 +15,8 @@ Public Class graph
             If pathLayer.LayerType = eLayerType.LineShapefile Then
                 Dim pathSf As MapWinGIS.Shapefile = pathLayer.GetObject
 
-                ' Lists field 0 of each layer's first shape. The handler matches this value
-                ' against layer names, so a path draws only when it equals its layer name.
+                ' Lists field 0 of each layer's first shape, the path's name. The handler finds
+                ' the layer by this value, so a renamed layer still draws.
                 arlist.Add(pathSf.CellValue(0, 0))
 
             End If
@@ -33,7 +33,7 @@ Public Class graph
     Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox1.SelectedIndexChanged
         Dim s As String = ComboBox1.SelectedValue
         For Each pathLayer As MapWindow.Interfaces.Layer In _mapWin.Layers
-            If pathLayer.Name = s Then
+            If pathLayer.LayerType = eLayerType.LineShapefile AndAlso pathLayer.GetObject.CellValue(0, 0) = s Then
                 Dim pathSf As MapWinGIS.Shapefile = pathLayer.GetObject
 
                 Dim table As DataTable = SkiPathPlugin.CalculateElevationProfile(pathSf, SkiPathPlugin.DemGrid)
@@ -68,7 +68,7 @@ Public Class graph
                 skiGraph.Refresh()
                 skiGraph.AxisChange()
 
-                ' Only the first layer with a matching name is drawn.
+                ' Only the first layer with a matching path name is drawn.
                 Return
             End If
         Next

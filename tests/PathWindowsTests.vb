@@ -26,6 +26,8 @@ Public Class PathWindowsTests
     <Fact>
     Public Sub DrawGraph_ListsThePaths_AndPlotsTheChosenOnesProfileAndSlope()
         Dim host As MapWindowHost = HostWithTwoPaths()
+        ' The paths are listed by their name field, which stays when the user renames a layer.
+        Layers(host)(2).Name = "gentle run"
         Dim window As Form = OpenWindow(host, "Draw Graph")
         Dim choice As ComboBox = window.Controls.OfType(Of ComboBox).Single()
         Dim plot As ZedGraphControl = window.Controls.OfType(Of ZedGraphControl).Single()

@@ -23,6 +23,7 @@ Public Class SkiPathPlugin
     Private _lastSkiShapefile As Shapefile
     Private _menuDrawPath As Boolean = False 'true/false on whether a ski path can be drawn based on DEM being loaded
     Private _menuDrawGraph As Boolean = False
+    Private _layerHandles As New List(Of Integer) 'layers this plug-in added, removed at Terminate
 
 #Region "IPlugin Members"
     Public ReadOnly Property Author() As String Implements MapWindow.Interfaces.IPlugin.Author
@@ -244,6 +245,7 @@ Public Class SkiPathPlugin
             'open it
             Try
                 Dim dem As MapWindow.Interfaces.Layer = _mapWin.Layers.Add(fileName, "DEM")
+                _layerHandles.Add(dem.Handle)
                 _mapWin.View.CursorMode = tkCursorMode.cmNone
 
                 'save the layer's grid to global Grid object
@@ -370,6 +372,7 @@ Public Class SkiPathPlugin
         ' The layer is added from the saved file on disk.
         Dim pathLayer As MapWindow.Interfaces.Layer = _mapWin.Layers.Add(pathName)
         pathLayer.Name = skiShpName
+        _layerHandles.Add(pathLayer.Handle)
 
         Return skiShp
 
@@ -614,7 +617,10 @@ Public Class SkiPathPlugin
     Public Sub Terminate() _
         Implements MapWindow.Interfaces.IPlugin.Terminate
         _mapWin.Menus.Remove("Ski Path Finder")
-        _mapWin.Layers.Clear()
+        ' Only the DEM and path layers that this plug-in added are removed; the user's own stay.
+        For Each layerHandle As Integer In _layerHandles
+            _mapWin.Layers.Remove(layerHandle)
+        Next
     End Sub
 
     Public ReadOnly Property Version() As String Implements MapWindow.Interfaces.IPlugin.Version

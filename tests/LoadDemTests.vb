@@ -4,16 +4,18 @@ Imports SkiPathFinder
 Public Class LoadDemTests
 
     <Fact>
-    Public Sub PluginAddsItsMenu_AndTerminateRemovesItAndTheLayers()
+    Public Sub PluginAddsItsMenu_AndTerminateRemovesItAndItsOwnLayers()
         Dim host As MapWindowHost = StartHost()
         Dim items = CType(host.MenuBar.Items("Ski Path Finder"), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text)
         Assert.Equal({"Load DEM", "Draw Ski Path", "Draw Graph", "Compare Ski Paths"}, items)
+        CType(host, IMapWin).Layers.Add(WriteDem({({1.0, 2.0})}), "user's map")
         LoadDem(host, WriteDem({({1.0, 2.0})}))
+        DrawPath(host, 0, 1)
 
         host.Close()
 
         Assert.Null(host.MenuBar.Items("Ski Path Finder"))
-        Assert.Empty(Layers(host))
+        Assert.Equal({"user's map"}, Layers(host).Select(Function(l) l.Name))
     End Sub
 
     <Fact>

@@ -22,6 +22,7 @@ Public Class MapWindowHost
     Private ReadOnly _layers As New List(Of Layer)
     Private ReadOnly _drawings As New Dictionary(Of Integer, List(Of DrawnLine))
     Private _newestDrawing As Integer = 0
+    Private _newestLayer As Integer = 0
     Private _mapCursor As tkCursor
     ' The map area's extent in map coordinates: left, bottom, width and height. It spans the last grid added.
     Private _extent As Double() = {0, 0, 1, 1}
@@ -174,13 +175,15 @@ Public Class MapWindowHost
             layer = New Layer(eLayerType.LineShapefile, sf)
         End If
         layer.Name = If(LayerName, Path.GetFileNameWithoutExtension(Filename))
+        _newestLayer += 1
+        layer.Handle = _newestLayer
         _layers.Add(layer)
         MapArea.Invalidate()
         Return layer
     End Function
 
-    Private Sub ClearLayers() Implements Layers.Clear
-        _layers.Clear()
+    Private Sub RemoveLayer(ByVal LayerHandle As Integer) Implements Layers.Remove
+        _layers.RemoveAll(Function(l) l.Handle = LayerHandle)
         MapArea.Invalidate()
     End Sub
 

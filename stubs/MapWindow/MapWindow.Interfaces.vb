@@ -76,7 +76,7 @@ Namespace MapWindow.Interfaces
         Inherits IEnumerable
         ''' <summary>Opens a .asc as a grid layer or a .shp as a line-shapefile layer; throws for a file it can't read.</summary>
         Function Add(ByVal Filename As String, Optional ByVal LayerName As String = Nothing) As Layer
-        Sub Clear()
+        Sub Remove(ByVal LayerHandle As Integer)
     End Interface
 
     Public Class Layer
@@ -88,6 +88,7 @@ Namespace MapWindow.Interfaces
         End Sub
 
         Public Property Name As String
+        Public Property Handle As Integer
         Public ReadOnly Property LayerType As eLayerType
 
         Public Function GetObject() As Object

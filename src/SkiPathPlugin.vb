@@ -363,8 +363,8 @@ Public Class SkiPathPlugin
         UpdateRiskValues(riskPercentageArray, skiShp)
 
         skiShp.StopEditingShapes()
-        skiShp.Close()
         skiShp.Save()
+        skiShp.Close()
 
         'save last shp to global shp layer
         _lastSkiShapefile = skiShp

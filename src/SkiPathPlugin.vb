@@ -234,7 +234,7 @@ Public Class SkiPathPlugin
         'opens a file dialog, loads a DEM file to be included in path analysis
         Dim fd As New OpenFileDialog
         fd.Title = "Please select a DEM"
-        fd.Filter = Me.DemGrid.CdlgFilter
+        fd.Filter = DemGrid.CdlgFilter
 
         Dim fileName As String
 
@@ -249,7 +249,7 @@ Public Class SkiPathPlugin
                 _mapWin.View.CursorMode = tkCursorMode.cmNone
 
                 'save the layer's grid to global Grid object
-                Me.DemGrid = dem.GetGridObject
+                DemGrid = dem.GetGridObject
 
                 'enable the draw ski path menu
                 Me._menuDrawPath = True

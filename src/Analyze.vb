@@ -11,20 +11,20 @@ Public Class Analyze
     Public Sub CompareSkiPaths(ByVal mapWin As IMapWin)
 
 
-        Dim DataTable As New DataTable
-        DataTable.Columns.Add(New DataColumn("path"))
-        DataTable.Columns.Add(New DataColumn("Normal Risk"))
-        DataTable.Columns.Add(New DataColumn("Moderate Risk"))
-        DataTable.Columns.Add(New DataColumn("High Risk"))
-        DataTable.Columns.Add(New DataColumn("Very High Risk"))
-        DataTable.Columns.Add(New DataColumn("Overall Risk"))
+        Dim comparisonTable As New DataTable
+        comparisonTable.Columns.Add(New DataColumn("path"))
+        comparisonTable.Columns.Add(New DataColumn("Normal Risk"))
+        comparisonTable.Columns.Add(New DataColumn("Moderate Risk"))
+        comparisonTable.Columns.Add(New DataColumn("High Risk"))
+        comparisonTable.Columns.Add(New DataColumn("Very High Risk"))
+        comparisonTable.Columns.Add(New DataColumn("Overall Risk"))
 
 
 
         For Each pathLayer As MapWindow.Interfaces.Layer In mapWin.Layers
             If pathLayer.LayerType = eLayerType.LineShapefile Then
                 Dim pathSf As MapWinGIS.Shapefile = pathLayer.GetObject
-                Dim newrow As DataRow = DataTable.NewRow
+                Dim newrow As DataRow = comparisonTable.NewRow
                 newrow(0) = pathSf.CellValue(0, 0)
                 newrow(1) = pathSf.CellValue(1, 0)
                 newrow(2) = pathSf.CellValue(2, 0)
@@ -45,14 +45,14 @@ Public Class Analyze
                     newrow(5) = "Very High"
                 End If
 
-                DataTable.Rows.Add(newrow)
+                comparisonTable.Rows.Add(newrow)
 
             End If
 
         Next
 
 
-        DataGridView1.DataSource = DataTable
+        DataGridView1.DataSource = comparisonTable
 
     End Sub
 

@@ -264,9 +264,9 @@ Public Class SkiPathPlugin
 
     Private Function GetNewPathName() As String
         'creates a folder if it doesnt exist and finds the next available path name.
-        Dim mydocs As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
+        Dim appDataFolder As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
 
-        Dim pathFolderName As String = mydocs + "\SkiPathFinder"
+        Dim pathFolderName As String = appDataFolder + "\SkiPathFinder"
         Dim pathFileName As String
         Dim pathNumber As Integer
 

@@ -183,7 +183,7 @@ Public Class SkiPathPlugin
             _mapWin.View.Draw.ClearDrawings()
 
             Dim pathName As String = GetNewPathName()
-            Dim pathShp = CreatePathShapefile(pathName, _listOfPoints)
+            CreatePathShapefile(pathName, _listOfPoints)
 
             ' Resetting the flags lets the next "Draw Ski Path" start fresh. _menuDrawGraph
             ' unlocks the Graph and Compare menus.
